@@ -32,6 +32,7 @@ ByVal cButtons As Integer, ByVal dwExtraInfo As Integer) As Boolean
     Private tx As Double
     Private ty As Double
     Private FingersCount As Integer
+    Private leftButtonDown As Boolean   'Updateが左ボタンを押しているか
   
     ''' <summary>
     ''' Creates the save folder before any save can run, and attaches Update so it runs on every
@@ -58,6 +59,43 @@ ByVal cButtons As Integer, ByVal dwExtraInfo As Integer) As Boolean
         Me.InitializeComponent()
     End Sub
 
+    ''' <summary>
+    ''' Runs on every rendered frame: moves the pointer to the frontmost finger, shows the finger on
+    ''' paintCanvas, and holds the left button down while the finger touches.
+    ''' </summary>
+    Private Sub Update(sender As Object, e As EventArgs)
+        Dim frame = leap.Frame()
+        paintCanvas.Strokes.Clear()
+
+        FingersCount = frame.Fingers.Count
+        If FingersCount = 0 Then
+            If leftButtonDown Then apimouse_event(MOUSEEVENTF_LEFTUP, 0, 0, 0, 0)
+            leftButtonDown = False
+            Return
+        End If
+
+        ' Leap Motionの座標を画面の座標へ変換 (the Leap's y grows upward, the screen's downward)
+        Dim finger = frame.Fingers.Frontmost
+        Dim normalized = frame.InteractionBox.NormalizePoint(finger.StabilizedTipPosition)
+        tx = normalized.x * windowWidth
+        ty = windowHeight - normalized.y * windowHeight
+        x = CType(tx, Integer)
+        y = CType(ty, Integer)
+        SetCursorPos(x, y)
+
+        Dim touching = finger.TouchZone = Global.Leap.Pointable.Zone.ZONE_TOUCHING
+        Dim canvasPoint = paintCanvas.PointFromScreen(New Point(x, y))
+        touchPoint = New System.Windows.Input.StylusPoint(canvasPoint.X, canvasPoint.Y)
+        touchIndicator.Color = If(touching, Colors.Red, Colors.Blue)
+        paintCanvas.Strokes.Add(New System.Windows.Ink.Stroke(New System.Windows.Input.StylusPointCollection({touchPoint}), touchIndicator))
+
+        ' 触れたら左ボタンを押し、離れたら離す
+        If touching <> leftButtonDown Then
+            apimouse_event(If(touching, MOUSEEVENTF_LEFTDOWN, MOUSEEVENTF_LEFTUP), 0, 0, 0, 0)
+            leftButtonDown = touching
+        End If
+    End Sub
+
     Private Sub inkCanvas1_MouseDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles inkCanvas1.MouseDown
         messageTextBlock.Text = String.Empty
         ' Removing the old rectangle keeps a single selection on the canvas; trimming becomes
@@ -70,13 +108,13 @@ ByVal cButtons As Integer, ByVal dwExtraInfo As Integer) As Boolean
             '起点を取得
             p = e.GetPosition(inkCanvas1)
 
-            ' The press point stays in p as the fixed corner, and MouseMove resizes the rectangle
-            ' relative to it.
+            ' The press point stays in p as the fixed corner; the rectangle starts 0 × 0 there, and
+            ' MouseMove resizes it relative to that corner.
             rect.SetValue(InkCanvas.LeftProperty, p.X)
             rect.SetValue(InkCanvas.TopProperty, p.Y)
 
-            rect.Width = p.X
-            rect.Height = p.Y
+            rect.Width = 0
+            rect.Height = 0
 
             Dim blackDolls = New DoubleCollection()
             blackDolls.Add(2)
@@ -94,8 +132,9 @@ ByVal cButtons As Integer, ByVal dwExtraInfo As Integer) As Boolean
 
     Private Sub inkCanvas1_MouseMove(sender As Object, e As System.Windows.Input.MouseEventArgs) Handles inkCanvas1.MouseMove
 
-        ' There is nothing to resize until the first press has created rect.
-        If rect Is Nothing Then Return
+        ' There is nothing to resize until the first press has created rect, and after the release
+        ' the selection stays as it was dragged.
+        If rect Is Nothing OrElse e.LeftButton <> System.Windows.Input.MouseButtonState.Pressed Then Return
 
 
         Dim w As Double
@@ -105,8 +144,8 @@ ByVal cButtons As Integer, ByVal dwExtraInfo As Integer) As Boolean
 
 
         ' A Rectangle cannot have a negative size, so when the pointer is left of or above the
-        ' start, that edge moves to the pointer instead. Example: start X 100, pointer X 40 gives
-        ' Left 40, Width 60.
+        ' start, that edge moves to the pointer instead, and back to the start when the pointer
+        ' passes it again. Example: start X 100, pointer X 40 gives Left 40, Width 60.
         w = p.X - Me.p.X
         h = p.Y - Me.p.Y
 
@@ -116,7 +155,7 @@ ByVal cButtons As Integer, ByVal dwExtraInfo As Integer) As Boolean
             rect.SetValue(InkCanvas.LeftProperty, p.X)
             rect.Width = Me.p.X - p.X
         Else
-
+            rect.SetValue(InkCanvas.LeftProperty, Me.p.X)
             rect.Width = w
         End If
         If h <= 0.1 Then
@@ -124,7 +163,7 @@ ByVal cButtons As Integer, ByVal dwExtraInfo As Integer) As Boolean
             rect.SetValue(InkCanvas.TopProperty, p.Y)
             rect.Height = Me.p.Y - p.Y
         Else
-
+            rect.SetValue(InkCanvas.TopProperty, Me.p.Y)
             rect.Height = h
         End If
 
