@@ -116,10 +116,10 @@ ByVal cButtons As Integer, ByVal dwExtraInfo As Integer) As Boolean
             rect.Width = 0
             rect.Height = 0
 
-            Dim blackDolls = New DoubleCollection()
-            blackDolls.Add(2)
-            blackDolls.Add(2)
-            rect.StrokeDashArray = blackDolls
+            Dim dashPattern = New DoubleCollection()
+            dashPattern.Add(2)
+            dashPattern.Add(2)
+            rect.StrokeDashArray = dashPattern
 
             rect.StrokeThickness = 3
             rect.Stroke = New SolidColorBrush(Colors.Gold)
