@@ -182,7 +182,6 @@ ByVal cButtons As Integer, ByVal dwExtraInfo As Integer) As Boolean
             bmp.BeginInit()
             bmp.StreamSource = fs
             bmp.EndInit()
-            Dim writeBmp As New WriteableBitmap(bmp)
 
             'Pbgra32 形式 bitmap に変換して取得
             Dim wb = BitmapFactory.ConvertToPbgra32Format(bmp)
